@@ -216,7 +216,8 @@ namespace AFConnectPC
 
             string firstComp = pathComps[0];
 
-            // Refresh directory info if needed
+            // Refresh directory info if needed; the lookup needs the directory's contents
+            m_isDirInfoRequested = true;
             RecheckFileInfoIfNeeded();
 
             if (!IsDirectory)

@@ -137,7 +137,7 @@ namespace AFConnectPC
 				{
 					if (g_genericFolder == null)
 					{
-						g_genericFolder = new AFCFileItem("Images\\Folder.png");
+						g_genericFolder = new AFCFileItem(Path.Combine("Images", "Folder.png"));
 					}
 
 					return g_genericFolder;
@@ -146,7 +146,7 @@ namespace AFConnectPC
 				{
 					if (g_genericFile == null)
 					{
-						g_genericFile = new AFCFileItem("Images\\File.png");
+						g_genericFile = new AFCFileItem(Path.Combine("Images", "File.png"));
 					}
 
 					return g_genericFile;
@@ -155,7 +155,7 @@ namespace AFConnectPC
 			else {
 				if (g_genericFile == null)
 				{
-					g_genericFile = new AFCFileItem("Images\\File.png");
+					g_genericFile = new AFCFileItem(Path.Combine("Images", "File.png"));
 				}
 				return g_genericFile;
 			}

@@ -41,6 +41,18 @@ namespace AFConnectPC
         private string m_name;
         #endregion
 
+        public AFCServer()
+        {
+            m_service = new DNSSDService();
+            m_eventManager = new DNSSDEventManager();
+            m_eventManager.ServiceRegistered += new _IDNSSDEvents_ServiceRegisteredEventHandler(this.ServiceRegistered);
+            m_eventManager.ServiceFound += new _IDNSSDEvents_ServiceFoundEventHandler(this.ServiceFound);
+            m_eventManager.ServiceLost += new _IDNSSDEvents_ServiceLostEventHandler(this.ServiceLost);
+            m_eventManager.ServiceResolved += new _IDNSSDEvents_ServiceResolvedEventHandler(this.ServiceResolved);
+            m_eventManager.QueryRecordAnswered += new _IDNSSDEvents_QueryRecordAnsweredEventHandler(this.QueryAnswered);
+            m_eventManager.OperationFailed += new _IDNSSDEvents_OperationFailedEventHandler(this.OperationFailed);
+        }
+
         public static void StartServer()
         {
             if (AFCServer.g_server == null)
@@ -442,6 +454,7 @@ namespace AFConnectPC
                 string str = headers["Content-Length"][0];
                 reqBodyLen = long.Parse(str);
             }
+            g_buffer = new byte[reqBodyLen];
             if (reqBodyLen > 0)
             {
                 Action<byte[], int, int, Action<int>, Action<Exception>> bodyCallback = (Action<byte[], int, int, Action<int>, Action<Exception>>)env["Owin.RequestBody"];

@@ -75,7 +75,11 @@ Public Class Updater
                                    ".  Would you like to download and " & _
                                    "install the new version now?"
 
-                Me.ShowDialog(Form.ActiveForm.ActiveControl)
+                If Form.ActiveForm Is Nothing Then
+                    Me.ShowDialog()
+                Else
+                    Me.ShowDialog(Form.ActiveForm.ActiveControl)
+                End If
 
             End If
         Catch ex As Exception

@@ -5,7 +5,8 @@ namespace AFConnectPC
 {
     static class Program
     {
-        
+        internal const string UpdateURL = "http://updates.example/awesomefiles/afc-upgrade.php";
+
         private static void CurrentDomain_UnhandledException(object sender, UnhandledExceptionEventArgs e)
         {
             var cr = new MPCrashReporter.CrashReporter((Exception)e.ExceptionObject);
@@ -32,7 +33,8 @@ namespace AFConnectPC
             AppDomain.CurrentDomain.UnhandledException +=new UnhandledExceptionEventHandler(CurrentDomain_UnhandledException);
 
             var u = new MPUpdater.Updater();
-            u.checkUrlForUpdate("http://updates.example/awesomefiles/afc-upgrade.php");
+            if (u.shouldCheckForUpdatesOnStart())
+                u.checkUrlForUpdate(UpdateURL);
             if (u.shouldCloseProgram)
             {
                 Application.Exit();

@@ -60,7 +60,7 @@ namespace Kayak
                     {
                         Serve(client.GetStream());
                     }
-                    catch (IOException exc)
+                    catch (Exception exc)
                     {
                         Extensions.WriteException(Console.Error, exc);
                     }

@@ -6,6 +6,12 @@ Public Class Updater
     Dim downloadURL As String
     Dim newVersionNumStr As String
 
+    Public Sub New()
+        Dim saved As Boolean = My.Settings.checkForUpdatesOnStart
+        InitializeComponent()
+        Me.CheckBox1.Checked = saved
+    End Sub
+
     Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
         My.Settings.checkForUpdatesOnStart = Me.CheckBox1.Checked
         My.Settings.Save()

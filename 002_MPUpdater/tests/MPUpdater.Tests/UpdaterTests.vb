@@ -105,7 +105,9 @@ Public Class UpdaterTests
         Dim updater As New Updater()
         updater.CheckBox1.Checked = False
         Global.MPUpdater.My.MySettings.Default.Reload()
-        Assert.False(updater.shouldCheckForUpdatesOnStart())
+        Dim reopened As New Updater()
+        Assert.False(reopened.shouldCheckForUpdatesOnStart())
+        Assert.False(reopened.CheckBox1.Checked)
     End Sub
 
     <Fact>

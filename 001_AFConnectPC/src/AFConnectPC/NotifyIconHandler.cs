@@ -16,12 +16,14 @@ namespace AFConnectPC
         {
             var menu = new ContextMenuStrip();
             menu.Items.Add("Settings...", null, delegate { ShowWelcome(); });
-            menu.Items.Add("Check for Updates...", null, delegate { new MPUpdater.Updater().manualUpdateCheck(Program.UpdateURL); });
-            menu.Items.Add("Quit", null, delegate
+            menu.Items.Add("Check for Updates...", null, delegate
             {
-                g_notifyIcon.Visible = false;
-                Application.Exit();
+                var updater = new MPUpdater.Updater();
+                updater.manualUpdateCheck(Program.UpdateURL);
+                if (updater.shouldCloseProgram)
+                    Quit();
             });
+            menu.Items.Add("Quit", null, delegate { Quit(); });
 
             g_notifyIcon = new NotifyIcon();
             g_notifyIcon.Icon = SystemIcons.Application;
@@ -29,6 +31,12 @@ namespace AFConnectPC
             g_notifyIcon.ContextMenuStrip = menu;
             g_notifyIcon.DoubleClick += delegate { ShowWelcome(); };
             g_notifyIcon.Visible = true;
+        }
+
+        private static void Quit()
+        {
+            g_notifyIcon.Visible = false;
+            Application.Exit();
         }
 
         // Shows the open Welcome window, the one that Program runs among them, or a new one.

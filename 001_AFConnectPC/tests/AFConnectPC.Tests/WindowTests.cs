@@ -1,6 +1,10 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Text;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
@@ -74,7 +78,7 @@ namespace AFConnectPC.Tests
         }
 
         [Fact]
-        public void TrayMenu_SettingsShowsWelcome_CheckSaysUpToDate_QuitEndsTheLoop()
+        public void TrayMenu_SettingsShowsWelcome_CheckSaysUpToDate_QuitOrDownloadNowEndsTheLoop()
         {
             NotifyIconHandler.SetupIcon();
             var icon = (NotifyIcon)typeof(NotifyIconHandler).GetField("g_notifyIcon", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
@@ -97,6 +101,76 @@ namespace AFConnectPC.Tests
             WhenShown<Welcome>(w => items[2].PerformClick());
             Application.Run();
             Assert.False(icon.Visible);
+
+            // A newer version answered at the update address: Download Now from the menu ends the loop too.
+            icon.Visible = true;
+            items[0].PerformClick();
+            IWebProxy direct = WebRequest.DefaultWebProxy;
+            TcpListener proxy = AnswerAsProxy(new Dictionary<string, byte[]>
+            {
+                { "/awesomefiles/afc-upgrade.php", Encoding.ASCII.GetBytes("999.0.0.0\nhttp://updates.example/afc-update.zip\n") },
+                { "/afc-update.zip", ZipOfMarker() },
+            });
+            try
+            {
+                WhenShown<MPUpdater.Updater>(u => Find<Button>(u, "btn_downloadNow").PerformClick());
+                WhenShown<Welcome>(w => items[1].PerformClick());
+                var deadline = new System.Windows.Forms.Timer() { Interval = 20000 };
+                deadline.Tick += delegate { Application.ExitThread(); };
+                deadline.Start();
+                Application.Run();
+                deadline.Dispose();
+            }
+            finally
+            {
+                proxy.Stop();
+                WebRequest.DefaultWebProxy = direct;
+            }
+            Assert.False(icon.Visible);
+        }
+
+        private static byte[] ZipOfMarker()
+        {
+            var zip = new MemoryStream();
+            using (var zipOut = new ICSharpCode.SharpZipLib.Zip.ZipOutputStream(zip))
+            {
+                zipOut.IsStreamOwner = false;
+                zipOut.PutNextEntry(new ICSharpCode.SharpZipLib.Zip.ZipEntry("AFCMarker.exe"));
+                byte[] exe = File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Marker.exe"));
+                zipOut.Write(exe, 0, exe.Length);
+            }
+            return zip.ToArray();
+        }
+
+        // Until stopped, answers as this process's web proxy with the bytes kept for each path.
+        private static TcpListener AnswerAsProxy(Dictionary<string, byte[]> files)
+        {
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            new Thread(() =>
+            {
+                try
+                {
+                    while (true)
+                        using (var client = listener.AcceptTcpClient())
+                        {
+                            var stream = client.GetStream();
+                            var reader = new StreamReader(stream);
+                            string path = new Uri(reader.ReadLine().Split(' ')[1]).AbsolutePath;
+                            while (reader.ReadLine().Length > 0) { }
+                            byte[] body = files[path];
+                            byte[] head = Encoding.ASCII.GetBytes("HTTP/1.0 200 OK\r\nContent-Length: " + body.Length + "\r\n\r\n");
+                            stream.Write(head, 0, head.Length);
+                            stream.Write(body, 0, body.Length);
+                        }
+                }
+                catch (SocketException)
+                {
+                    // stopped
+                }
+            }) { IsBackground = true }.Start();
+            WebRequest.DefaultWebProxy = new WebProxy("127.0.0.1", ((IPEndPoint)listener.LocalEndpoint).Port);
+            return listener;
         }
 
         [Fact]

@@ -50,10 +50,8 @@ namespace AFConnectPC
                 {
                     Console.Error.WriteLine("Exception trying to initialize AFCFileEnum for file reading");
                     Kayak.Extensions.WriteException(Console.Error, ex);
-                    m_bufferFull = null;
-                    // A file that cannot be opened behaves like an empty one: Current is null and
-                    // MoveNext returns false at once.
-                    m_isEmptyFile = true;
+                    // A file that cannot be opened fails the answer instead of being sent as empty.
+                    throw;
                 }
             }
 
@@ -116,18 +114,16 @@ namespace AFConnectPC
                 catch (Exception ex)
                 {
                     Kayak.Extensions.WriteException(Console.Error, ex);
-                    // A read error ends the enumeration as if the file were empty; the stream
-                    // stays open until Dispose.
-                    m_isEmptyFile = true;
-                    return false;
+                    // A read error fails the answer instead of ending it as if the file were
+                    // complete; the stream stays open until Dispose.
+                    throw;
                 }
 
             }
 
             public void Reset()
             {
-                // Seeking back to the start lets the same enumerator send the file again; nothing
-                // happens if opening failed.
+                // Seeking back to the start lets the same enumerator send the file again.
                 if (!m_isEmptyFile)
                 {
                     if (m_fileStream.Position != 0)

@@ -10,8 +10,8 @@ using System.Drawing;
 namespace AFConnectPC
 {
 	/// <summary>
-	/// Pairs a cached icon bitmap with the file item pointing at its saved PNG, keyed by the
-	/// bitmap's hash code.
+	/// Pairs a cached icon bitmap with the file item pointing at its saved PNG, keyed by a hash
+	/// of the bitmap's pixels.
 	/// </summary>
 	class FileIconPair
 	{
@@ -89,8 +89,11 @@ namespace AFConnectPC
 						newBitmap.MakeTransparent();
 
 						// The PNG file name and the cache lookup both use this hash, so one hash
-						// always maps to one file in the shared folder.
-						var bitmapHash = newBitmap.GetHashCode();
+						// always maps to one file in the shared folder, and equal icons share it.
+						var bitmapHash = 17;
+						for (int x = 0; x < newBitmap.Width; x++)
+							for (int y = 0; y < newBitmap.Height; y++)
+								bitmapHash = bitmapHash * 31 + newBitmap.GetPixel(x, y).ToArgb();
 						foreach(FileIconPair existingPair in g_pairs) {
 							if (existingPair.m_iconHash == bitmapHash) {
 								return existingPair.m_item; // found the existing item

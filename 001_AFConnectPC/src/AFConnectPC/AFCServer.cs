@@ -17,7 +17,6 @@ namespace AFConnectPC
         #endregion
 
         #region Statics
-        private static byte[] g_buffer = null;
         private static string g_requestUri = null;
         private static int g_debugState = 0;
 
@@ -25,8 +24,6 @@ namespace AFConnectPC
         private static Action<Exception> g_error;
 
         private static AFCServer g_server = null;
-
-        private static string g_requestDepth;
 
         private static object getResponseLock = new object();
         public static bool b_programShouldExit = false;
@@ -79,6 +76,7 @@ namespace AFConnectPC
 
         private static string httpFormattedDate(DateTime date)
         {
+            date = date.ToUniversalTime();
             string day = "Sun";
             switch (date.DayOfWeek)
             {
@@ -186,7 +184,8 @@ namespace AFConnectPC
 
                 if (base64Str != null && base64Str.Length != 0)
                 {
-                    byte[] base64Bytes = Convert.FromBase64String(base64Str);
+                    byte[] base64Bytes = null;
+                    try { base64Bytes = Convert.FromBase64String(base64Str); } catch (FormatException) { }
 
                     if (base64Bytes != null)
                     {
@@ -306,6 +305,8 @@ namespace AFConnectPC
 					return;
 				}
 				Console.Error.WriteLine("Unhandled method, {0}", method);
+                respond("405 Method Not Allowed", new Dictionary<string, IList<string>>() {
+                    { "Allow", new[] { "GET, HEAD, PROPFIND" } }, { "Content-Length", new[] { "0" } }, { "Server", new[]{ "AFConnect,1.000" } } }, new object[] { null });
 			}));
             try
             {
@@ -378,6 +379,8 @@ namespace AFConnectPC
             if (requestedItem.IsDirectory)
             {
                 Console.Out.WriteLine("Responding for a directory in GET...");
+                g_respond("200 OK", new Dictionary<string, IList<string>>() {
+                    { "Content-Length", new[] { "0" } }, { "Server", new[]{ "AFConnect,1.000" } } }, new object[] { null });
                 return;
             }
 
@@ -436,71 +439,74 @@ namespace AFConnectPC
         public static void HandleMethodPROPFIND(IDictionary<string, object> env, Action<string,
             IDictionary<string, IList<string>>, IEnumerable<object>> respond, Action<Exception> error)
         {
+            // The request's values stay with this request until its body has arrived, however
+            // many other requests are answered meanwhile.
             IDictionary<string, IList<string>> headers = (IDictionary<string, IList<string>>)env["Owin.RequestHeaders"];
-            g_requestUri = (string)env["Owin.RequestUri"];
-            g_respond = respond;
-            g_error = error;
-            g_requestDepth = "0";
+            string requestUri = (string)env["Owin.RequestUri"];
+            string requestDepth = "0";
 
             if (headers.ContainsKey("Depth"))
             {
                 IList<string> val = headers["Depth"];
                 if (val.Count > 0)
-                    g_requestDepth = val[0];
+                    requestDepth = val[0];
             }
             long reqBodyLen = 0;
             if (headers.ContainsKey("Content-Length"))
             {
                 string str = headers["Content-Length"][0];
-                reqBodyLen = long.Parse(str);
+                long.TryParse(str, out reqBodyLen);
             }
-            g_buffer = new byte[reqBodyLen];
+            byte[] buffer = new byte[reqBodyLen];
             if (reqBodyLen > 0)
             {
                 Action<byte[], int, int, Action<int>, Action<Exception>> bodyCallback = (Action<byte[], int, int, Action<int>, Action<Exception>>)env["Owin.RequestBody"];
-                bodyCallback(g_buffer, 0, (int)reqBodyLen, new Action<int>(AFCServer.propfindBodyDelegate),
+                bodyCallback(buffer, 0, (int)reqBodyLen,
+                    (int bytesWritten) => AFCServer.propfindBodyDelegate(buffer, bytesWritten, requestUri, requestDepth, respond, error),
                     (Exception exc) =>
                     {
                         Kayak.Extensions.WriteException(Console.Error, exc);
+                        error(exc);
                     }
                     );
             }
             else
             {
-                AFCServer.propfindBodyDelegate(g_buffer.Length);
+                AFCServer.propfindBodyDelegate(buffer, buffer.Length, requestUri, requestDepth, respond, error);
             }
         }
 
-        private static void propfindBodyDelegate(int bytesWritten)
+        private static void propfindBodyDelegate(byte[] buffer, int bytesWritten, string requestUri, string requestDepth, Action<string,
+            IDictionary<string, IList<string>>, IEnumerable<object>> respond, Action<Exception> error)
         {
             try
             {
-                string[] props = XMLPropfindParser.ParseXML(g_buffer, bytesWritten);
+                string[] props = XMLPropfindParser.ParseXML(buffer, bytesWritten);
                 List<AFCFileItem> fileList = new List<AFCFileItem>(80);
-                string requestPath = unescapeTempClientFix(g_requestUri);
+                string requestPath = unescapeTempClientFix(requestUri);
                 AFCFileItem requestedItem = IsPathWithinRoot(requestPath) ? AFCFileItem.GetItemByPath(requestPath) : null;
                 if (requestedItem == null)
                 {
                     Console.Error.WriteLine("Could not find a root item!!!");
-                    g_error(new Exception("Could not find a root item!!!"));
+                    error(new Exception("Could not find a root item!!!"));
                     return;
                 }
-                if (g_requestDepth == "0")
+                if (requestDepth == "0")
                 {
                     fileList.Add(requestedItem);
                 }
-                else if (g_requestDepth.Contains("1"))
+                else if (requestDepth.Contains("1"))
                 {
-                    if (g_requestDepth.Contains("noroot") == false)
+                    if (requestDepth.Contains("noroot") == false)
                         fileList.Add(requestedItem);
                     foreach (AFCFileItem child in requestedItem.Children)
                     {
                         fileList.Add(child);
                     }
                 }
-                else if (g_requestDepth.Contains("infinity"))
+                else if (requestDepth.Contains("infinity"))
                 {
-                    if (g_requestDepth.Contains("noroot") == false)
+                    if (requestDepth.Contains("noroot") == false)
                         fileList.Add(requestedItem);
                     foreach (AFCFileItem child in requestedItem.Children)
                     {
@@ -558,13 +564,13 @@ namespace AFConnectPC
                     { "Last-Modified", new[]{ AFCServer.httpFormattedDate(requestedItem.LastModified) } },
                 };
 
-                g_respond("207 Multi-Status", headers, objArray);
+                respond("207 Multi-Status", headers, objArray);
             }
             catch (Exception exc)
             {
                 Console.Error.WriteLine("Caught an exception while trying to respond to a PROPFIND");
                 Kayak.Extensions.WriteException(Console.Error, exc);
-                g_error(exc);
+                error(exc);
             }
         }
 

@@ -138,7 +138,7 @@ namespace AFConnectPC
             {
                 Console.Out.WriteLine("WARNING: found a % in the xml: {0}", s);
             }
-            return System.Text.Encoding.ASCII.GetBytes(sb.ToString());
+            return System.Text.Encoding.UTF8.GetBytes(sb.ToString());
         }
         
     }

@@ -99,6 +99,9 @@ namespace Kayak
             bool responded = false;
             Action<string, IDictionary<string, IList<string>>, IEnumerable<object>> respond = (status, responseHeaders, body) =>
             {
+                // The body is started before anything is written, so that one that cannot start
+                // (a file that cannot be opened) still gets an error answer.
+                IEnumerator<object> chunks = body == null ? null : body.GetEnumerator();
                 responded = true;
                 var head = new StringBuilder("HTTP/1.1 ").Append(status).Append("\r\n");
                 foreach (var header in responseHeaders)
@@ -106,14 +109,17 @@ namespace Kayak
                         head.Append(header.Key).Append(": ").Append(value).Append("\r\n");
                 byte[] headBytes = Encoding.ASCII.GetBytes(head.Append("\r\n").ToString());
                 stream.Write(headBytes, 0, headBytes.Length);
-                if (body == null)
+                if (chunks == null)
                     return;
-                // Each chunk is written before the next is asked for; foreach disposes the enumerator.
-                foreach (object chunk in body)
+                // Each chunk is written before the next is asked for.
+                using (chunks)
                 {
-                    byte[] data = chunk as byte[];
-                    if (data != null)
-                        stream.Write(data, 0, data.Length);
+                    while (chunks.MoveNext())
+                    {
+                        byte[] data = chunks.Current as byte[];
+                        if (data != null)
+                            stream.Write(data, 0, data.Length);
+                    }
                 }
             };
             Action<Exception> error = exc =>

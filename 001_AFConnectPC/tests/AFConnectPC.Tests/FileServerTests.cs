@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -26,11 +27,16 @@ namespace AFConnectPC.Tests
 
         private static string[] Hrefs(HttpResult result)
         {
-            return Regex.Matches(result.Text, "<D:href>(.*?)</D:href>").Cast<Match>().Select(m => m.Groups[1].Value).ToArray();
+            return Hrefs(result.Text);
+        }
+
+        private static string[] Hrefs(string text)
+        {
+            return Regex.Matches(text, "<D:href>(.*?)</D:href>").Cast<Match>().Select(m => m.Groups[1].Value).ToArray();
         }
 
         [Fact]
-        public void Get_SendsTheFileBytes()
+        public void Get_SendsTheFileBytes_OrFailsWhenItCannotBeRead()
         {
             var big = HttpResult.Send("GET", "/big.bin");
             Assert.Equal("200 OK", big.Status);
@@ -42,6 +48,9 @@ namespace AFConnectPC.Tests
             Assert.Empty(empty.Body);
 
             Assert.Equal("spaced", HttpResult.Send("GET", "/with%20space.txt").Text);
+
+            using (new FileStream(Path.Combine(fixture.Root, "with space.txt"), FileMode.Open, FileAccess.ReadWrite, FileShare.None))
+                Assert.Equal("500 Internal Server Error", HttpResult.Send("GET", "/with%20space.txt").Status);
         }
 
         [Theory]
@@ -53,13 +62,23 @@ namespace AFConnectPC.Tests
             Assert.Equal("404 Not Found", HttpResult.Send("GET", target).Status);
         }
 
-        [Fact]
-        public void Head_Gives200WithContentLengthZero()
+        [Theory]
+        [InlineData("HEAD", "/big.bin")]
+        [InlineData("GET", "/sub")]
+        public void HeadOrFolderGet_Gives200WithContentLengthZero(string method, string target)
         {
-            var result = HttpResult.Send("HEAD", "/big.bin");
+            var result = HttpResult.Send(method, target);
             Assert.Equal("200 OK", result.Status);
             Assert.Equal("0", result.Headers["Content-Length"]);
             Assert.Empty(result.Body);
+        }
+
+        [Fact]
+        public void OtherMethods_Give405()
+        {
+            var result = HttpResult.Send("OPTIONS", "/");
+            Assert.Equal("405 Method Not Allowed", result.Status);
+            Assert.Equal("GET, HEAD, PROPFIND", result.Headers["Allow"]);
         }
 
         [Theory]
@@ -75,7 +94,7 @@ namespace AFConnectPC.Tests
         }
 
         [Fact]
-        public void Propfind_GivesThePropsAskedFor_AllWhenNone()
+        public void Propfind_GivesThePropsAskedFor_AllWhenNone_NamesInUtf8()
         {
             string body = "<?xml version=\"1.0\"?><D:propfind xmlns:D=\"DAV:\"><D:prop><D:displayname/></D:prop></D:propfind>";
             var named = HttpResult.Send("PROPFIND", "/sub/child.txt", "Depth: 0\r\n", body);
@@ -87,6 +106,27 @@ namespace AFConnectPC.Tests
             Assert.Contains("<D:getcontentlength>5</D:getcontentlength>", all.Text);
             Assert.Contains("<D:resourcetype><D:resourcetype/></D:resourcetype>", all.Text);
             Assert.Contains("<D:getlastmodified>", all.Text);
+
+            Assert.Contains("<D:displayname>caf\u00e9.txt</D:displayname>", HttpResult.Send("PROPFIND", "/caf%C3%A9.txt", "Depth: 0\r\n").Text);
+        }
+
+        [Fact]
+        public void Propfind_AnswersEachRequestForItsOwnPath_WhileABodyIsStillComing()
+        {
+            Action<int> bodyArrived = null;
+            var answers = new Dictionary<string, string>();
+            Func<string, string, IDictionary<string, object>> request = (uri, length) => new Dictionary<string, object>()
+            {
+                { "Owin.RequestUri", uri },
+                { "Owin.RequestHeaders", new Dictionary<string, IList<string>>() { { "Depth", new[] { "0" } }, { "Content-Length", new[] { length } } } },
+                { "Owin.RequestBody", new Action<byte[], int, int, Action<int>, Action<Exception>>((buffer, offset, count, done, fail) => bodyArrived = done) },
+            };
+            AFCServer.HandleMethodPROPFIND(request("/sub", "5"), (status, headers, body) => answers["/sub"] = Encoding.UTF8.GetString((byte[])body.First()), null);
+            AFCServer.HandleMethodPROPFIND(request("/empty.txt", "0"), (status, headers, body) => answers["/empty.txt"] = Encoding.UTF8.GetString((byte[])body.First()), null);
+            bodyArrived(0);
+
+            Assert.Equal(new[] { "/sub" }, Hrefs(answers["/sub"]));
+            Assert.Equal(new[] { "/empty.txt" }, Hrefs(answers["/empty.txt"]));
         }
 
         [Fact]

@@ -24,6 +24,7 @@ namespace AFConnectPC.Tests
             File.WriteAllBytes(Path.Combine(Root, "big.bin"), BigFile);
             File.WriteAllText(Path.Combine(Root, "empty.txt"), "");
             File.WriteAllText(Path.Combine(Root, "with space.txt"), "spaced");
+            File.WriteAllText(Path.Combine(Root, "caf\u00e9.txt"), "accent");
             Directory.CreateDirectory(Path.Combine(Root, "sub"));
             File.WriteAllText(Path.Combine(Root, "sub", "child.txt"), "child");
 

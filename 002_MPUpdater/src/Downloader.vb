@@ -51,20 +51,22 @@ Public Class Downloader
             End Try
         End If
 
+        Dim wr As HttpWebResponse = Nothing
+        Dim tgtStream As FileStream = Nothing
         Try
 
             Dim bwr As WebRequest = HttpWebRequest.Create(targetURL)
             bwr.Timeout = 2000
-            Dim wr As HttpWebResponse = bwr.GetResponse()
+            wr = bwr.GetResponse()
 
-            totalFileSize = wr.ContentLength
+            totalFileSize = Math.Max(wr.ContentLength, 0)
 
             Dim dataStream As Stream = wr.GetResponseStream
             Dim respStream As Stream = wr.GetResponseStream
 
             totalBytesDownloaded = 0
 
-            Dim tgtStream As New FileStream(releasePath, FileMode.CreateNew)
+            tgtStream = New FileStream(releasePath, FileMode.CreateNew)
             Dim buffer(4096) As [Byte]
             Dim bytesRead As Integer = dataStream.Read(buffer, 0, 4096)
 
@@ -77,12 +79,19 @@ Public Class Downloader
 
             Loop
 
+            If totalBytesDownloaded < totalFileSize Then
+                Throw New IOException("The connection closed before the whole file arrived.")
+            End If
+
             tgtStream.Close()
             dataStream.Close()
 
         Catch ex As Exception
 
             MsgBox("Error saving new version.  Error code = " + ex.ToString())
+            If tgtStream IsNot Nothing Then tgtStream.Close()
+            If wr IsNot Nothing Then wr.Close()
+            File.Delete(releasePath)
 
         End Try
 
@@ -117,8 +126,10 @@ Public Class Downloader
             Exit Sub
         End If
 
-        Dim progress As Double = totalBytesDownloaded / totalFileSize
-        progressBar1.Value = progress * 100
+        If totalFileSize > 0 Then
+            Dim progress As Double = totalBytesDownloaded / totalFileSize
+            progressBar1.Value = progress * 100
+        End If
 
         Refresh()
 
@@ -154,7 +165,7 @@ Public Class Downloader
 
                 totalBytesDownloaded = 0
                 Dim bytesRead As Integer = zipStream.Read(buffer, 0, 2048)
-                totalFileSize = ze.Size
+                totalFileSize = Math.Max(ze.Size, 0)
 
                 Do While (bytesRead > 0)
                     outStream.Write(buffer, 0, bytesRead)
@@ -169,6 +180,7 @@ Public Class Downloader
             End If
             ze = zipStream.GetNextEntry()
         Loop
+        zipStream.Close()
 
         If (Not File.Exists(installerPath)) Then
             installerPath = Nothing

@@ -5,6 +5,7 @@ Public Class Updater
 
     Dim downloadURL As String
     Dim newVersionNumStr As String
+    Dim checkFailed As Boolean
 
     Public Sub New()
         Dim saved As Boolean = My.Settings.checkForUpdatesOnStart
@@ -26,9 +27,12 @@ Public Class Updater
         My.Settings.Save()
 
         b_updateAvailable = False
+        checkFailed = False
         checkUrlForUpdate(upgradeURL)
 
-        If b_updateAvailable = False Then
+        If checkFailed Then
+            MsgBox("Could not check for a new version of " & My.Application.Info.ProductName & ".")
+        ElseIf b_updateAvailable = False Then
             MsgBox("Your current version " & My.Application.Info.Version.ToString() & " of " & My.Application.Info.ProductName & " is up to date.")
         End If
 
@@ -38,10 +42,11 @@ Public Class Updater
     Public Sub checkUrlForUpdate(ByVal upgradeURL As String)
 
         Dim updateAvailable As Boolean = False
+        Dim reader As System.IO.StreamReader = Nothing
         Try
             Dim client As New System.Net.WebClient()
             Dim stream As System.IO.Stream = client.OpenRead(upgradeURL)
-            Dim reader As New System.IO.StreamReader(stream)
+            reader = New System.IO.StreamReader(stream)
             Dim nextLine As String = reader.ReadLine()
 
             newVersionNumStr = nextLine
@@ -91,9 +96,12 @@ Public Class Updater
         Catch ex As Exception
 
             'not successful downloading or installing new version.
-            'this is not a major problem and something the user does
-            'not need to be notified about
+            'at start this is not a major problem and something the user does
+            'not need to be notified about; a manual check says so
+            checkFailed = True
 
+        Finally
+            If reader IsNot Nothing Then reader.Close()
         End Try
 
     End Sub

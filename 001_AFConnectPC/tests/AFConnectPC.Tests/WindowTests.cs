@@ -89,30 +89,30 @@ namespace AFConnectPC.Tests
             items[0].PerformClick();
             Assert.Contains(Application.OpenForms.OfType<Welcome>(), w => w.Visible);
 
-            string said = null;
-            WhenShown<Form>(box =>
-            {
-                said = (string)box.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box);
-                box.Close();
-            });
-            items[1].PerformClick();
-            Assert.Contains("is up to date", said);
-
-            WhenShown<Welcome>(w => items[2].PerformClick());
-            Application.Run();
-            Assert.False(icon.Visible);
-
-            // A newer version answered at the update address: Download Now from the menu ends the loop too.
-            icon.Visible = true;
-            items[0].PerformClick();
+            // An older version answered at the update address: the check says up to date.
             IWebProxy direct = WebRequest.DefaultWebProxy;
-            TcpListener proxy = AnswerAsProxy(new Dictionary<string, byte[]>
-            {
-                { "/awesomefiles/afc-upgrade.php", Encoding.ASCII.GetBytes("999.0.0.0\nhttp://updates.example/afc-update.zip\n") },
-                { "/afc-update.zip", ZipOfMarker() },
-            });
+            var answers = new Dictionary<string, byte[]> { { "/awesomefiles/afc-upgrade.php", Encoding.ASCII.GetBytes("0.9.0.0\n") } };
+            TcpListener proxy = AnswerAsProxy(answers);
             try
             {
+                string said = null;
+                WhenShown<Form>(box =>
+                {
+                    said = (string)box.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box);
+                    box.Close();
+                });
+                items[1].PerformClick();
+                Assert.Contains("is up to date", said);
+
+                WhenShown<Welcome>(w => items[2].PerformClick());
+                Application.Run();
+                Assert.False(icon.Visible);
+
+                // A newer version answered: Download Now from the menu ends the loop too.
+                icon.Visible = true;
+                items[0].PerformClick();
+                answers["/awesomefiles/afc-upgrade.php"] = Encoding.ASCII.GetBytes("999.0.0.0\nhttp://updates.example/afc-update.zip\n");
+                answers["/afc-update.zip"] = ZipOfMarker();
                 WhenShown<MPUpdater.Updater>(u => Find<Button>(u, "btn_downloadNow").PerformClick());
                 WhenShown<Welcome>(w => items[1].PerformClick());
                 var deadline = new System.Windows.Forms.Timer() { Interval = 20000 };

@@ -4,6 +4,7 @@ Public Class LoopbackServer
 
     Private ReadOnly listener As New HttpListener()
     Public ReadOnly Files As New Dictionary(Of String, Byte())
+    Public ReadOnly CutShort As New HashSet(Of String) ' these promise the whole file but send half of it
     Public ReadOnly BaseUrl As String
 
     Public Sub New()
@@ -31,6 +32,11 @@ Public Class LoopbackServer
                 Dim body As Byte() = Nothing
                 If Files.TryGetValue(context.Request.Url.AbsolutePath, body) Then
                     context.Response.ContentLength64 = body.Length
+                    If CutShort.Contains(context.Request.Url.AbsolutePath) Then
+                        context.Response.OutputStream.Write(body, 0, body.Length \ 2)
+                        context.Response.Abort()
+                        Continue Do
+                    End If
                     context.Response.OutputStream.Write(body, 0, body.Length)
                 Else
                     context.Response.StatusCode = 404

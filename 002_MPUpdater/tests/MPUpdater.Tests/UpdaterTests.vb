@@ -77,7 +77,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Public Sub ManualCheck_ClearsTheSkippedVersion_AndSaysUpToDate()
+    Public Sub ManualCheck_ClearsTheSkippedVersion_SaysUpToDate_OrThatItCouldNotCheck()
         Global.MPUpdater.My.MySettings.Default.skipVersionNumber = Newer
         Dim said As New List(Of String)
         Using answerMessages As Timer = AnswerMessageBoxes(said)
@@ -88,8 +88,10 @@ Public Class UpdaterTests
             Assert.Empty(said)
 
             Assert.False(New Updater().manualUpdateCheck(server.VersionFile(CurrentVersion, "update.zip")))
+            Assert.False(New Updater().manualUpdateCheck(server.VersionFile("not a version", "update.zip")))
         End Using
-        Assert.Equal({"Your current version " & CurrentVersion & " of " & Program.GetCustomAttributes(GetType(Reflection.AssemblyProductAttribute), False).Cast(Of Reflection.AssemblyProductAttribute)().First().Product & " is up to date."}, said)
+        Dim product As String = Program.GetCustomAttributes(GetType(Reflection.AssemblyProductAttribute), False).Cast(Of Reflection.AssemblyProductAttribute)().First().Product
+        Assert.Equal({"Your current version " & CurrentVersion & " of " & product & " is up to date.", "Could not check for a new version of " & product & "."}, said)
     End Sub
 
     <Fact>
@@ -110,18 +112,43 @@ Public Class UpdaterTests
         Assert.False(reopened.CheckBox1.Checked)
     End Sub
 
-    <Fact>
-    Public Sub DownloadNow_StartsTheExeFromTheZip_OrSaysTheDownloadFailed()
-        Dim marker As String = Path.Combine(Path.GetTempPath(), "Marker.exe.ran")
-        File.Delete(marker)
-        Dim zip As New MemoryStream()
+    ' A stream that cannot seek, so that a zip written into it gives its entry no size.
+    Private Class OneWayStream
+        Inherits MemoryStream
+        Public Overrides ReadOnly Property CanSeek As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+    End Class
+
+    ' A zip holding Marker.exe, written into the given stream.
+    Private Shared Function MarkerZip(ByVal zip As MemoryStream) As Byte()
         Using zipOut As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(zip)
             zipOut.IsStreamOwner = False
             zipOut.PutNextEntry(New ICSharpCode.SharpZipLib.Zip.ZipEntry("Marker.exe"))
             Dim exe As Byte() = File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Marker.exe"))
             zipOut.Write(exe, 0, exe.Length)
         End Using
-        server.Files("/update.zip") = zip.ToArray()
+        Return zip.ToArray()
+    End Function
+
+    ' Waits up to 30 s for the file that Marker.exe leaves when it runs, then removes it.
+    Private Shared Function MarkerRan(ByVal marker As String) As Boolean
+        Dim waited As Integer = 0
+        Do Until File.Exists(marker) OrElse waited > 30000
+            Threading.Thread.Sleep(100)
+            waited += 100
+        Loop
+        MarkerRan = File.Exists(marker)
+        File.Delete(marker)
+    End Function
+
+    <Fact>
+    Public Sub DownloadNow_StartsTheExeFromTheZip_OrSaysTheDownloadFailed()
+        Dim marker As String = Path.Combine(Path.GetTempPath(), "Marker.exe.ran")
+        File.Delete(marker)
+        server.Files("/update.zip") = MarkerZip(New MemoryStream())
 
         Dim updater As New Updater()
         Check(updater, server.VersionFile(Newer, "update.zip"), "btn_downloadNow")
@@ -129,19 +156,23 @@ Public Class UpdaterTests
         Dim downloader As Downloader = Application.OpenForms.OfType(Of Downloader)().Last()
         Assert.Equal(100, CType(downloader.Controls("progressBar1"), ProgressBar).Value)
         downloader.Close()
-        Dim waited As Integer = 0
-        Do Until File.Exists(marker) OrElse waited > 30000
-            Threading.Thread.Sleep(100)
-            waited += 100
-        Loop
-        Assert.True(File.Exists(marker))
+        Assert.True(MarkerRan(marker))
+
+        server.Files("/streamed.zip") = MarkerZip(New OneWayStream())
+        Assert.True(New Downloader().downloadAndInstallURL(server.BaseUrl & "streamed.zip"))
+        Assert.True(MarkerRan(marker))
 
         Dim said As New List(Of String)
         Dim failing As New Updater()
         Using AnswerMessageBoxes(said)
             Check(failing, server.VersionFile(Newer, "missing.zip"), "btn_downloadNow")
+            Assert.False(failing.shouldCloseProgram)
+            Assert.Equal("Error download file update.", said.Last())
+
+            server.Files("/cut.zip") = server.Files("/update.zip")
+            server.CutShort.Add("/cut.zip")
+            Assert.False(New Downloader().downloadAndInstallURL(server.BaseUrl & "cut.zip"))
         End Using
-        Assert.False(failing.shouldCloseProgram)
         Assert.Equal("Error download file update.", said.Last())
     End Sub
 End Class

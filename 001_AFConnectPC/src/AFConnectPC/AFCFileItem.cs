@@ -23,7 +23,6 @@ namespace AFConnectPC
             private byte[] m_bufferFull;
             private byte[] m_tmpSmallerBuffer;
             private bool m_doUseFullBuffer;
-            private bool m_isEmptyFile;
 
             private System.IO.FileStream m_fileStream;
 
@@ -42,7 +41,6 @@ namespace AFConnectPC
                 m_parent = parent;
                 m_bufferFull = new byte[ChunkMaxSize];
                 m_doUseFullBuffer = true;
-                m_isEmptyFile = false;
                 m_debugBytePos = 0;
                 m_debugByteTotal = (ulong)(m_fileStream.Length);
                 }
@@ -70,9 +68,6 @@ namespace AFConnectPC
             {
                 get
                 {
-                    if (m_isEmptyFile)
-                        return null;
-
                     // A full chunk returns the shared buffer itself, which the next MoveNext
                     // overwrites, so consumers must use or copy each chunk before advancing.
                     if (m_doUseFullBuffer)
@@ -85,9 +80,6 @@ namespace AFConnectPC
 
             public bool MoveNext()
             {
-                if (m_isEmptyFile)
-                    return false;
-
                 try
                 {
                     int nrRead = m_fileStream.Read(m_bufferFull, 0, ChunkMaxSize);
@@ -124,13 +116,10 @@ namespace AFConnectPC
             public void Reset()
             {
                 // Seeking back to the start lets the same enumerator send the file again.
-                if (!m_isEmptyFile)
-                {
-                    if (m_fileStream.Position != 0)
-                        m_fileStream.Seek(0, System.IO.SeekOrigin.Begin);
+                if (m_fileStream.Position != 0)
+                    m_fileStream.Seek(0, System.IO.SeekOrigin.Begin);
 
-                    m_doUseFullBuffer = true;
-                }
+                m_doUseFullBuffer = true;
                 
             }
         }

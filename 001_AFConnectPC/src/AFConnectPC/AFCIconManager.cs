@@ -62,63 +62,58 @@ namespace AFConnectPC
 			}
 
 			try {
-				var iconImage = IconFromFilePath(item.FullPath);
-				if (iconImage != null)
+				var bitmap = IconFromFilePath(item.FullPath);
+				if (bitmap != null)
 				{
-					Bitmap bitmap = iconImage;
-					if (bitmap != null)
+					Bitmap newBitmap;
+					// Icons larger than 100 in either side are scaled to exactly 100x100, so a
+					// non-square icon loses its aspect ratio.
+					if (bitmap.Width > 100 || bitmap.Height > 100)
 					{
-						Bitmap newBitmap;
-						// Icons larger than 100 in either side are scaled to exactly 100x100, so a
-						// non-square icon loses its aspect ratio.
-						if (bitmap.Width > 100 || bitmap.Height > 100)
-						{
-							newBitmap = new Bitmap((Image)bitmap, 100, 100);
-						}
-						else
-						{
-							newBitmap = bitmap;
-						}
-						// The original is disposed only when a scaled copy replaced it; otherwise
-						// it is the bitmap kept and saved.
-						if (newBitmap != bitmap)
-						{
-							bitmap.Dispose();
-						}
-
-						newBitmap.MakeTransparent();
-
-						// The PNG file name and the cache lookup both use this hash, so one hash
-						// always maps to one file in the shared folder, and equal icons share it.
-						var bitmapHash = 17;
-						for (int x = 0; x < newBitmap.Width; x++)
-							for (int y = 0; y < newBitmap.Height; y++)
-								bitmapHash = bitmapHash * 31 + newBitmap.GetPixel(x, y).ToArgb();
-						foreach(FileIconPair existingPair in g_pairs) {
-							if (existingPair.m_iconHash == bitmapHash) {
-								return existingPair.m_item; // found the existing item
-							}
-						}
-
-						// We don't have it, create one
-						string filename;
-						string appAppFolder = System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData);
-						filename = string.Format("{0}\\Selmelin\\AwesomeFilesConnect", appAppFolder);
-						// CreateDirectory does nothing if the folder already exists, so it is safe
-						// on every call.
-						Directory.CreateDirectory( filename );
-						filename = string.Format("{0}\\{1}.png", filename, bitmapHash);
-						newBitmap.Save(filename, System.Drawing.Imaging.ImageFormat.Png);
-
-						var pair = new FileIconPair();
-						var iconItem = new AFCFileItem(filename);
-						pair.m_item = iconItem;
-						pair.m_bitmap = newBitmap;
-						pair.m_iconHash = bitmapHash;
-						g_pairs.Add(pair);
-
-						return pair.m_item;
+						newBitmap = new Bitmap(bitmap, 100, 100);
 					}
+					else
+					{
+						newBitmap = bitmap;
+					}
+					// The original is disposed only when a scaled copy replaced it; otherwise
+					// it is the bitmap kept and saved.
+					if (newBitmap != bitmap)
+					{
+						bitmap.Dispose();
+					}
+
+					newBitmap.MakeTransparent();
+
+					// The PNG file name and the cache lookup both use this hash, so one hash
+					// always maps to one file in the shared folder, and equal icons share it.
+					var bitmapHash = 17;
+					for (int x = 0; x < newBitmap.Width; x++)
+						for (int y = 0; y < newBitmap.Height; y++)
+							bitmapHash = bitmapHash * 31 + newBitmap.GetPixel(x, y).ToArgb();
+					foreach(FileIconPair existingPair in g_pairs) {
+						if (existingPair.m_iconHash == bitmapHash) {
+							return existingPair.m_item; // found the existing item
+						}
+					}
+
+					// We don't have it, create one
+					string filename;
+					string appDataFolder = System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData);
+					filename = string.Format("{0}\\Selmelin\\AwesomeFilesConnect", appDataFolder);
+					// CreateDirectory does nothing if the folder already exists, so it is safe
+					// on every call.
+					Directory.CreateDirectory( filename );
+					filename = string.Format("{0}\\{1}.png", filename, bitmapHash);
+					newBitmap.Save(filename, System.Drawing.Imaging.ImageFormat.Png);
+
+					var pair = new FileIconPair();
+					pair.m_item = new AFCFileItem(filename);
+					pair.m_bitmap = newBitmap;
+					pair.m_iconHash = bitmapHash;
+					g_pairs.Add(pair);
+
+					return pair.m_item;
 				}
 			} catch(Exception e) {
 				Console.Out.WriteLine("Got an exception while trying to get a new file icon: {0}", e);

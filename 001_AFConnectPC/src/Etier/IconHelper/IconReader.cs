@@ -61,7 +61,6 @@ namespace Etier.IconHelper
 			// 16 is FILE_ATTRIBUTE_DIRECTORY, so a null path yields the generic folder icon.
 			Shell32.SHGetFileInfo(null, 16, ref shfi, (uint)Marshal.SizeOf(shfi), flags);
 
-			Icon.FromHandle(shfi.hIcon);
 			Icon icon = (Icon)Icon.FromHandle(shfi.hIcon).Clone(); // Get a copy that doesn't use the original handle
 			User32.DestroyIcon(shfi.hIcon); // Clean up native icon to prevent resource leak
 

@@ -256,10 +256,10 @@ namespace AFConnectPC
             }
 			this.server.Host(new OwinApplication(delegate(IDictionary<string, object> env, Action<string, IDictionary<string, IList<string>>, IEnumerable<object>> respond, Action<Exception> error)
 			{
-                string cpassword = Properties.Settings.Default.ClientUsername;
-                if (cpassword == null)
+                string cusername = Properties.Settings.Default.ClientUsername;
+                if (cusername == null)
                 {
-                    cpassword = "";
+                    cusername = "";
                 }
                 string npassword = Properties.Settings.Default.Password;
                 if (npassword == null)

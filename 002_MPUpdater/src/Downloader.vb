@@ -62,7 +62,6 @@ Public Class Downloader
             totalFileSize = Math.Max(wr.ContentLength, 0)
 
             Dim dataStream As Stream = wr.GetResponseStream
-            Dim respStream As Stream = wr.GetResponseStream
 
             totalBytesDownloaded = 0
 
